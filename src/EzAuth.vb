@@ -35,6 +35,15 @@ Module EzAuth
     ''' sees it on failure, so the order of appends is part of its meaning.
     ''' </summary>
     Public sChkAuthErrCode As String
+    ''' <summary>
+    ''' A pass, kept so that later calls skip the check.
+    ''' </summary>
+    Private bgEzAuthIsPass As Boolean
+    ''' <summary>
+    ''' Adapters counted by EzAuth_GetMacAdd, and their addresses from slot 1. Ezdd_5 counts them a
+    ''' second time when the local check fails, so the array has room for many adapters.
+    ''' </summary>
+    Public iCarNum As Integer, sCarAdd(100) As String
     Public dtID_CreateTime As Date
     Private sChkCode As String, sChkCode_2 As String
     Public sgEzAuth_DvbExpDate As String, sgEzAuth_ForDvbChk_Code As String

@@ -236,6 +236,17 @@ Module EzFileDir
 End Module
 
 
+Module EzUtl
+    ''' <summary>
+    ''' Returns the path with each "/" and "\" as the system's directory separator: "\" on Windows
+    ''' and "/" on Linux.
+    ''' </summary>
+    Public Function EzUtl_ChkFileBackSlash(sFname As String) As String
+        Return sFname.Replace("\"c, "/"c).Replace("/"c, IO.Path.DirectorySeparatorChar)
+    End Function
+End Module
+
+
 Module EzIni
     Public Sub EzIni_Start()
         Dim bFind As Boolean
@@ -320,6 +331,10 @@ MyNext:
         End If
     End Function
     Private bGetNetWork As Boolean
+    ''' <summary>
+    ''' The folder set by ez.ini: sEzApr by localpath or networkpath, sEzAprU by localpath only.
+    ''' </summary>
+    Public sEzApr As String, sEzAprU As String
     Private Sub EzIni_Start_FindIniFile_ChkVal(S1 As String, S2 As String)
         ' Keys are case-insensitive, and unknown keys are ignored. "network" must come before
         ' "networkpath" in the file, because networkpath only applies if network is already
