@@ -162,7 +162,7 @@ Module EzAuth
             End If
         Next iL
 
-        sAuthEzCp = sgEzCadAuth_AppPath & "\support"
+        sAuthEzCp = sgEzCadAuth_AppPath & "/support"
         sACode = ""
         ' Looks the entry up by the full "00-MA-..." form, not by the stripped sC1.
         sACode = Ez_GetAuthCode_ReadAuthCode_FromTxtFile(sAuthEzCp, s1)
@@ -1180,7 +1180,7 @@ Module EzAuth
         Dim iR, iC, iX As Integer, iM As Integer
         Dim MyFile As String, sT() As String
         Dim objF As Object
-        MyFile = sMdbPath & "\\ezauth.txt"
+        MyFile = sMdbPath & "/ezauth.txt"
         If bgEzFile_FileExist(MyFile) = True Then
             objF = bgEzFile_ReadFile(MyFile)
             If TypeName(objF) = "Nothing" Then

@@ -281,9 +281,8 @@ Module EzIni
     End Sub
 
     Private Function EzIni_Start_FindIniFile(sPath As String) As Boolean
-        ' Mixing "/" from the folder list with "\" here still gives a path that Windows
-        ' accepts.
-        Dim sIniFile As String = sPath & "\ez.ini"
+        ' "/" as in the folder list: Windows accepts it, and Mono finds the file with it.
+        Dim sIniFile As String = sPath & "/ez.ini"
         Dim oResult
 
         If EzFileDir.bgEzFile_FileExist(sIniFile) = True Then
