@@ -51,4 +51,10 @@ Friend Module Host
         Return tick
     End Function
 
+    ''' <summary>The text of an open message box, which Mono keeps in the form's msgbox_text.</summary>
+    Friend Function MessageOf(fBox As Form) As String
+        Return CStr(fBox.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or
+            Reflection.BindingFlags.Instance).GetValue(fBox))
+    End Function
+
 End Module
