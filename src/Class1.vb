@@ -118,6 +118,7 @@ Public Class Class1
 
         Try
             Frm1 = Application.DocumentManager.MdiActiveDocument
+            Frm1.SendStringToExecute(sScript, True, False, False)
         Catch ex As ZwSoft.ZwCAD.Runtime.Exception
 
         End Try
