@@ -87,6 +87,7 @@ Public Module ZwCadHost
         Do While line IsNot Nothing
             Dim words As String() = line.Trim().Split(New Char() {" "c}, 3, StringSplitOptions.RemoveEmptyEntries)
             If words.Length = 0 Then
+                ' A blank line does nothing.
             ElseIf String.Equals(words(0), "SETVAR", StringComparison.OrdinalIgnoreCase) AndAlso words.Length > 1 Then
                 If words.Length = 2 Then
                     Console.WriteLine(Convert.ToString(ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable(words(1)), CultureInfo.InvariantCulture))

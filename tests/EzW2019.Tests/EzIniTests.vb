@@ -2,7 +2,7 @@ Public Class EzIniTests
 
     <Fact>
     Public Sub TheFirstFolderHoldingEzIniWins()
-        Dim sDrive As String = NewDrive("# localpath=c:/comment" & vbLf & vbLf & "localpath=c:/first")
+        NewDrive("# localpath=c:/comment" & vbLf & vbLf & "localpath=c:/first")
         Directory.CreateDirectory("c:/ez2019/lsp")
         File.WriteAllText("c:/ez2019/lsp/ez.ini", "localpath=c:/second")
 

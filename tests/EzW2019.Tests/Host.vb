@@ -8,13 +8,12 @@
 Friend Module Host
 
     ''' <summary>A new working folder holding c:/ezw2019/support/ez.ini with sIni in it.</summary>
-    Friend Function NewDrive(Optional sIni As String = "localpath=c:/ezw2019") As String
+    Friend Sub NewDrive(Optional sIni As String = "localpath=c:/ezw2019")
         Dim sDrive As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Directory.CreateDirectory(Path.Combine(sDrive, "c:/ezw2019/support"))
         File.WriteAllText(Path.Combine(sDrive, "c:/ezw2019/support/ez.ini"), sIni)
         Environment.CurrentDirectory = sDrive
-        Return sDrive
-    End Function
+    End Sub
 
     ''' <summary>Types the lines into the host with the plug-in loaded, and returns what it printed.</summary>
     Friend Function Run(ParamArray sLines As String()) As String
