@@ -58,7 +58,7 @@ Module EzPstair_Sub
 
         ' users5 holds up to 16 comma-separated fields, in the same order they are written below.
         ' An empty variable keeps every default. An empty field between commas gives Val 0, which
-        ' overwrites the default. Fields past the 16th are ignored.
+        ' overwrites the default, except the type's. Fields past the 16th are ignored.
         For I As Integer = 1 To X1
             If Mid(A_Str_rd, I, 1) = "," Then
                 Sub_Num = Sub_Num + 1
@@ -88,7 +88,8 @@ Module EzPstair_Sub
                     Case 11
                         iEzPstair_StepNo2 = CInt(Val(str1))
                     Case 12
-                        iEzPstair_Ptype = CInt(Val(str1))
+                        ' A 0, which a run that did not end with OK writes, keeps the default type.
+                        If Val(str1) <> 0 Then iEzPstair_Ptype = CInt(Val(str1))
                     Case 13
                         iEzPstair_3P = CInt(Val(str1))
 
@@ -150,7 +151,7 @@ Module EzPstair_Sub
                 Case 11
                     iEzPstair_StepNo2 = CInt(Val(str1))
                 Case 12
-                    iEzPstair_Ptype = CInt(Val(str1))
+                    If Val(str1) <> 0 Then iEzPstair_Ptype = CInt(Val(str1))
                 Case 13
                     iEzPstair_3P = CInt(Val(str1))
 

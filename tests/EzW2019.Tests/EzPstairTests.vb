@@ -28,7 +28,7 @@ Public Class EzPstairTests
     End Sub
 
     <Fact>
-    Public Sub Cancel_WritesTypeZeroAndKeepsTheRest()
+    Public Sub Cancel_WritesTypeZeroAndKeepsTheRest_AndTheNextRunOpensTypeOne()
         Dim sUsers5 As String = RunStair(sPreset,
             Sub(f)
                 f.Controls("txtStepNo").Text = "14"
@@ -36,6 +36,16 @@ Public Class EzPstairTests
             End Sub)
 
         Assert.Equal("200, 190, 50, 40, 25, 4, 6, 7, 9, 10, 12,0, 0,1,0,0", sUsers5)
+
+        Dim sTitles As New List(Of String)
+        sUsers5 = RunStair(sUsers5,
+            Sub(f)
+                sTitles.Add(f.Text)
+                Press(f, "btnOK")
+            End Sub)
+
+        Assert.Equal({"EzPstair"}, sTitles)
+        Assert.Equal("200, 190, 50, 40, 25, 4, 6, 7, 9, 10, 12, 1, 0,1,0,0", sUsers5)
     End Sub
 
     <Fact>
