@@ -111,7 +111,7 @@ Module EzFileDir
     Public Function bgEzFile_DelFile(sFile As String) As Boolean
         Dim bResult As Boolean = False
         Dim fi As New System.IO.FileInfo(sFile)
-        If fi.Exists Then fi.Delete()
+        If fi.Exists Then fi.Delete() : bResult = True
         Return bResult
     End Function
 
