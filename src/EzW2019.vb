@@ -1,9 +1,9 @@
 Imports System.Text
-Imports ZWCADAPPS = ZwManaged.ApplicationServices
-Imports ZWCADDB = ZwManaged.DatabaseServices
-Imports ZWCADGE = ZwManaged.Geometry
+Imports ZWCADAPPS = ZwSoft.ZwCAD.ApplicationServices
+Imports ZWCADDB = ZwSoft.ZwCAD.DatabaseServices
+Imports ZWCADGE = ZwSoft.ZwCAD.Geometry
 
-Imports ZWCADED = ZwManaged.EditorInput
+Imports ZWCADED = ZwSoft.ZwCAD.EditorInput
 
 Module EzFileDir
     Public Function bgEzFile_DirExist(sDir As String) As Boolean
