@@ -36,11 +36,9 @@ Module EzFileDir
     ''' </summary>
     Public Function sgEzFile_CutFileExtName(sFname As String) As String
         Dim i As Integer = 1
-        Dim nMyAsc As Integer
         Dim nLenFname As Integer = Len(sFname)
         Dim sName As String = ""
         For i = nLenFname To 1 Step -1
-            nMyAsc = Asc(Mid(sFname, i, 1))
             If Asc(Mid(sFname, i, 1)) = 92 Or Asc(Mid(sFname, i, 1)) = 47 Then '\  /
                 sName = sFname
                 ' Setting i to 1 ends the loop, because Next then steps it to 0.
@@ -197,10 +195,7 @@ Module EzFileDir
     ''' not passed to the caller.
     ''' </summary>
     Public Sub bgEzFile_WriteTxtFile(sFname As String, Lst As List(Of String))
-        Dim bResult As Boolean = True
-        Dim fi2 As IO.FileInfo
         Try
-            fi2 = New IO.FileInfo(sFname)
             Dim x2 As New IO.StreamWriter(sFname, False, System.Text.Encoding.GetEncoding("Big5"))
             For Each s As String In Lst
                 x2.WriteLine(s)
@@ -210,17 +205,13 @@ Module EzFileDir
         Catch ex As Exception
             MsgBox(sFname & " 路徑無法製作檔案 !!")
         End Try
-        fi2 = Nothing
     End Sub
     ''' <summary>
     ''' Adds to the end of the file, creating it if it does not exist, in the same Big5 encoding
     ''' as the write routine.
     ''' </summary>
     Public Sub bgEzFile_AppendTxtFile(sFname As String, Lst As List(Of String))
-        Dim bResult As Boolean = True
-        Dim fi2 As IO.FileInfo
         Try
-            fi2 = New IO.FileInfo(sFname)
             Dim x2 As New IO.StreamWriter(sFname, True, System.Text.Encoding.GetEncoding("Big5"))
             For Each s As String In Lst
                 x2.WriteLine(s)
@@ -230,7 +221,6 @@ Module EzFileDir
         Catch ex As Exception
             MsgBox(sFname & " 路徑無法製作檔案 !!")
         End Try
-        fi2 = Nothing
     End Sub
 
 End Module
