@@ -81,7 +81,7 @@ Public Class Class1
         Dim sFname2 As String
         Dim bBool As Boolean
         '
-        Dim Frm1 As Document
+        Dim ActiveDoc As Document
         '
         Dim I As Integer
         For I = 1 To 10
@@ -117,8 +117,8 @@ Public Class Class1
         sScript = "(load" & Chr(34) & "app" & Chr(34) & ") "
 
         Try
-            Frm1 = Application.DocumentManager.MdiActiveDocument
-            Frm1.SendStringToExecute(sScript, True, False, False)
+            ActiveDoc = Application.DocumentManager.MdiActiveDocument
+            ActiveDoc.SendStringToExecute(sScript, True, False, False)
         Catch ex As ZwSoft.ZwCAD.Runtime.Exception
 
         End Try

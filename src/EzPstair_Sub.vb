@@ -48,10 +48,10 @@ Module EzPstair_Sub
 
         '-----读取users5的系统变量
 
-        Dim A_Str_rd As String, X1 As Integer '读取字符串长度
+        Dim A_Str_rd As String, iLen As Integer '读取字符串长度
         Dim Sub_Num As Integer, str1 As String
         A_Str_rd = ZwSoft.ZwCAD.ApplicationServices.Application.GetSystemVariable("users5")
-        X1 = Len(A_Str_rd)
+        iLen = Len(A_Str_rd)
 
         Sub_Num = 0 : str1 = ""
 
@@ -59,7 +59,7 @@ Module EzPstair_Sub
         ' users5 holds up to 16 comma-separated fields, in the same order they are written below.
         ' An empty variable keeps every default. An empty field between commas gives Val 0, which
         ' overwrites the default, except the type's. Fields past the 16th are ignored.
-        For I As Integer = 1 To X1
+        For I As Integer = 1 To iLen
             If Mid(A_Str_rd, I, 1) = "," Then
                 Sub_Num = Sub_Num + 1
                 Select Case Sub_Num

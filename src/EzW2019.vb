@@ -19,13 +19,13 @@ Module EzFileDir
     End Function
     Public Function bgEzFile_FileExist(sFile As String) As Boolean
         Dim bResult As Boolean = False
-        Dim di As New IO.FileInfo(sFile)
-        If di.Exists = True Then
+        Dim fi As New IO.FileInfo(sFile)
+        If fi.Exists = True Then
             bResult = True
         Else
             bResult = False
         End If
-        di = Nothing
+        fi = Nothing
         Return bResult
     End Function
 
@@ -152,13 +152,13 @@ Module EzFileDir
     ''' </summary>
     Public Function bgEzFile_CopyFile(sFmName As String, sToName As String, bOverRide As Boolean) As Boolean
         Dim bResult As Boolean = False
-        Dim MakeDir As String
+        Dim sToDir As String
 
         If bgEzFile_FileExist(sFmName) = True Then
-            MakeDir = System.IO.Path.GetDirectoryName(sToName)
+            sToDir = System.IO.Path.GetDirectoryName(sToName)
 
 
-            If System.IO.Directory.Exists(MakeDir) Then
+            If System.IO.Directory.Exists(sToDir) Then
 
                 Dim myFileInfo As New IO.FileInfo(sFmName)
                 myFileInfo.CopyTo(sToName, bOverRide)
