@@ -53,7 +53,7 @@ Module EzAuth
     ''' Diagnostic listing of IPv4-capable adapters. Each adapter raises two modal message boxes, so
     ''' it blocks the UI once per adapter.
     ''' </summary>
-    Public Sub DisplayIPv6NetworkInterfaces()
+    Public Sub DisplayIPv4NetworkInterfaces()
         Dim nics As NetworkInterface() = NetworkInterface.GetAllNetworkInterfaces()
         Dim computerProperties As IPGlobalProperties = IPGlobalProperties.GetIPGlobalProperties()
 
